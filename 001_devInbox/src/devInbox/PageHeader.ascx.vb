@@ -1,0 +1,35 @@
+Namespace devInbox
+Public MustInherit Class PageHeader
+    Inherits System.Web.UI.UserControl
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Public sPageTitle As String
+
+    Public Property PageTitle() As String
+        Get
+            Return sPageTitle
+        End Get
+        Set(ByVal Value As String)
+            sPageTitle = Value
+        End Set
+    End Property
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    End Sub
+
+End Class
+End Namespace
