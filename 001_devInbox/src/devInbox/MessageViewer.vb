@@ -63,6 +63,8 @@ Public Class MessageViewer
         Dim att As Attachment
 
         For Each att In InlineAttachments
+            ' A part with neither a Content-ID nor a location is not one that the HTML refers to.
+            If att.ContentID = "" And att.Location = "" Then Continue For
 
             Dim key As String = att.ContentID
             If key = "" Then
