@@ -98,7 +98,10 @@ Public Class WebmailTests
         Assert.Matches("name=""cmdNext""[^<]*disabled", b.Page)
         Assert.Equal(Convert.FromBase64String("R0lGODlhAQABAAAAACw="), b.Bytes("getimg.aspx?cid=logo@x").Content.ReadAsByteArrayAsync().Result)
 
-        b.Get(Regex.Match(b.Page, "viewattachment\.aspx\?type=text%2fplain&aid=[^""]+").Value)
+        Dim view As String = Regex.Match(b.Page, "viewattachment\.aspx\?type=text%2fplain&aid=[^""]+").Value
+        b.Post("cmdInbox", "Inbox")
+        Assert.EndsWith("/inbox.aspx?page=1", b.Url)
+        b.Get(view)
         Assert.Contains("<pre>a note", b.Page)
 
         Dim file As Net.Http.HttpResponseMessage = b.Bytes("getattachment.aspx?msgid=1&aid=2")
@@ -124,10 +127,15 @@ Public Class WebmailTests
         Assert.Matches("name=""cmdPrev""[^<]*disabled", b.Page)
         Assert.DoesNotMatch("name=""cmdNext""[^<]*disabled", b.Page)
 
-        b.Get("read.aspx?msgid=2")
+        b.Post("cmdNext", "Next >")
+        Assert.EndsWith("/read.aspx?msgid=2", b.Url)
         Assert.DoesNotMatch("name=""cmdPrev""[^<]*disabled", b.Page)
         Assert.Matches("name=""cmdNext""[^<]*disabled", b.Page)
-        b.Get(Regex.Match(b.Page, "viewattachment\.aspx\?type=message%2frfc822&aid=[^""]+").Value)
+        Dim view As String = Regex.Match(b.Page, "viewattachment\.aspx\?type=message%2frfc822&aid=[^""]+").Value
+        b.Post("cmdDelete", "Delete")
+        Assert.Contains("Total 1 messages.", b.Page)
+        Assert.Equal("Kinds", Messages().Single().Subject)
+        b.Get(view)
         Assert.Contains("<b>Subject:</b> Inner<br><hr>Hello Bob,<br>see you.", b.Page)
     End Sub
 

@@ -155,7 +155,7 @@ Public Class MailMessage
         ElseIf entity.IsAttachment OrElse Not TypeOf entity Is MimePart OrElse Not (entity.ContentType.IsMimeType("text", "*") OrElse entity.ContentType.IsMimeType("image", "*")) Then
             Attachments.Add(ToAttachment(entity))
         Else
-            Dim part As New MailPart With {.ContentType = entity.ContentType.MimeType.ToLowerInvariant(), .Data = ToAttachment(entity).GetBinaryData()}
+            Dim part As New MailPart With {.ContentType = entity.ContentType.MimeType.ToLowerInvariant(), .Data = Decode(entity).ToArray()}
             If TypeOf entity Is TextPart Then part.Body = CType(entity, TextPart).Text
             DisplayableParts.Add(part)
             If part.ContentType = "text/html" AndAlso HTMLMessage.Body = "" Then HTMLMessage.Body = part.Body
@@ -170,17 +170,22 @@ Public Class MailMessage
 
     Private Shared Function ToAttachment(ByVal entity As MimeEntity) As Attachment
         Dim att As New Attachment With {.ContentType = entity.ContentType.MimeType.ToLowerInvariant(), .ContentID = If(entity.ContentId, "")}
-        Dim data As New MemoryStream
         If entity.ContentLocation IsNot Nothing Then att.Location = entity.ContentLocation.OriginalString
+        If TypeOf entity Is MimePart Then att.FileName = If(CType(entity, MimePart).FileName, "")
+        att.LoadFromStream(Decode(entity))
+        Return att
+    End Function
+
+    ' A part's decoded content; for a message/rfc822 part, the whole message.
+    Private Shared Function Decode(ByVal entity As MimeEntity) As MemoryStream
+        Dim data As New MemoryStream
         If TypeOf entity Is MessagePart Then
             CType(entity, MessagePart).Message.WriteTo(data)
         ElseIf TypeOf entity Is MimePart Then
-            att.FileName = If(CType(entity, MimePart).FileName, "")
             CType(entity, MimePart).Content.DecodeTo(data)
         End If
         data.Position = 0
-        att.LoadFromStream(data)
-        Return att
+        Return data
     End Function
 
     ' Builds the MIME message and sends it by plain SMTP on port 25, logging in where the server offers AUTH.
