@@ -83,6 +83,12 @@ Public Module Mailbox
         End Using
     End Sub
 
+    Public Function Count() As Integer
+        Using client As Pop3Client = Open()
+            Return client.Count
+        End Using
+    End Function
+
     Public Function Messages() As List(Of MimeMessage)
         Using client As Pop3Client = Open()
             Return Enumerable.Range(0, client.Count).Select(Function(i) client.GetMessage(i)).ToList()
@@ -92,7 +98,7 @@ Public Module Mailbox
     ' Waits until the mailbox holds count messages.
     Public Sub WaitFor(ByVal count As Integer)
         For i As Integer = 1 To 100
-            If Messages().Count >= count Then Return
+            If Mailbox.Count() >= count Then Return
             Threading.Thread.Sleep(200)
         Next
         Throw New TimeoutException("the mailbox did not get " & count & " messages")
@@ -103,7 +109,7 @@ Public Module Mailbox
         Using client As New MailKit.Net.Smtp.SmtpClient
             client.Connect("127.0.0.1", 25, SecureSocketOptions.None)
             For Each text As String In texts
-                Dim count As Integer = Messages().Count
+                Dim count As Integer = Mailbox.Count()
                 client.Send(MimeMessage.Load(New MemoryStream(System.Text.Encoding.UTF8.GetBytes(text))))
                 WaitFor(count + 1)
             Next

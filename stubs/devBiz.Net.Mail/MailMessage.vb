@@ -7,6 +7,10 @@ Public Class EmailAddress
     Public Name As String = ""
     Public EMail As String = ""
 
+    Friend Shared Function FromMailbox(ByVal box As MailboxAddress) As EmailAddress
+        Return New EmailAddress With {.Name = If(box.Name, ""), .EMail = box.Address}
+    End Function
+
     Public Overrides Function ToString() As String
         If Name = "" Then Return EMail
         Return Name & " <" & EMail & ">"
@@ -19,7 +23,7 @@ Public Class EmailAddressCollection
     ' Adds a typed address, "Name <a@b>" or "a@b"; text that holds none adds nothing.
     Public Overloads Sub Add(ByVal address As String)
         Dim parsed As MailboxAddress = Nothing
-        If MailboxAddress.TryParse(address, parsed) Then MyBase.Add(New EmailAddress With {.Name = If(parsed.Name, ""), .EMail = parsed.Address})
+        If MailboxAddress.TryParse(address, parsed) Then MyBase.Add(EmailAddress.FromMailbox(parsed))
     End Sub
 
     Public Overrides Function ToString() As String
@@ -119,12 +123,9 @@ Public Class MailMessage
 
     Friend Sub Load(ByVal message As MimeMessage)
         For Each box As MailboxAddress In message.From.Mailboxes.Take(1)
-            From.Name = If(box.Name, "")
-            From.EMail = box.Address
+            From = EmailAddress.FromMailbox(box)
         Next
-        For Each box As MailboxAddress In message.To.Mailboxes
-            [To].Add(New EmailAddress With {.Name = If(box.Name, ""), .EMail = box.Address})
-        Next
+        [To].AddRange(message.To.Mailboxes.Select(AddressOf EmailAddress.FromMailbox))
         Subject = If(message.Subject, "")
         [Date] = If(message.Headers(HeaderId.Date), "").Trim()
         If message.Headers.Contains(HeaderId.XPriority) Then
