@@ -117,7 +117,7 @@ Public Class WebmailTests
             "--m" & vbLf & "Content-Type: image/gif" & vbLf & "Content-Disposition: inline" & vbLf & "Content-Transfer-Encoding: base64" & vbLf & vbLf & "R0lGODlhAQABAAAAACw=" & vbLf &
             "--m--" & vbLf),
             Mail("Forwarded", "Content-Type: multipart/mixed; boundary=m" & vbLf & vbLf & "--m" & vbLf & Plain &
-            "--m" & vbLf & "Content-Type: message/rfc822" & vbLf & vbLf & Mail("Inner", Plain) & "--m--" & vbLf))
+            "--m" & vbLf & "Content-Type: message/rfc822" & vbLf & "Content-Disposition: attachment; filename=""inner.eml""" & vbLf & vbLf & Mail("Inner", Plain) & "--m--" & vbLf))
         Dim b As Browser = Browser.SignIn()
         b.Get("read.aspx?msgid=1")
         Assert.Contains("line one<br>line two", b.Page)
@@ -132,6 +132,10 @@ Public Class WebmailTests
         Assert.DoesNotMatch("name=""cmdPrev""[^<]*disabled", b.Page)
         Assert.Matches("name=""cmdNext""[^<]*disabled", b.Page)
         Dim view As String = Regex.Match(b.Page, "viewattachment\.aspx\?type=message%2frfc822&aid=[^""]+").Value
+        Assert.Contains(">inner.eml</a> (1 K)", b.Field("lblAttachments"))
+        b.Post("cmdForward", "Forward")
+        Assert.Equal("inner.eml (1 K)<br>", b.Field("lblAttachments"))
+        b.Get("read.aspx?msgid=2")
         b.Post("cmdDelete", "Delete")
         Assert.Contains("Total 1 messages.", b.Page)
         Assert.Equal("Kinds", Messages().Single().Subject)

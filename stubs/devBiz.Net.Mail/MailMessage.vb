@@ -172,7 +172,7 @@ Public Class MailMessage
     Private Shared Function ToAttachment(ByVal entity As MimeEntity) As Attachment
         Dim att As New Attachment With {.ContentType = entity.ContentType.MimeType.ToLowerInvariant(), .ContentID = If(entity.ContentId, "")}
         If entity.ContentLocation IsNot Nothing Then att.Location = entity.ContentLocation.OriginalString
-        If TypeOf entity Is MimePart Then att.FileName = If(CType(entity, MimePart).FileName, "")
+        att.FileName = If(If(entity.ContentDisposition?.FileName, entity.ContentType.Name), "")
         att.LoadFromStream(Decode(entity))
         Return att
     End Function
