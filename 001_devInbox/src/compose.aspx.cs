@@ -44,8 +44,8 @@ public class compose : System.Web.UI.Page
 				if (("" + Request["mailto"]) != "")
 				{
 					msg.To.Add(Request["mailto"]);
-					Session["devInboxMessage"] = msg.GetXML();
 				}
+				Session["devInboxMessage"] = msg.GetXML();
 			}
 		}
 
@@ -125,6 +125,7 @@ public class compose : System.Web.UI.Page
 			{
 				lblMsg.Text = "Your email has been sent.";
 				msg = new MailMessage();
+				Session["devInboxMessage"] = msg.GetXML();
 			}
 		}
 	}

@@ -20,21 +20,26 @@ public class getattachment : System.Web.UI.Page
 	{
 		CheckLogin();
 
-		iMsgID = Convert.ToInt32(Request["msgid"]);
+		try
+		{
+			iMsgID = Convert.ToInt32(Request["msgid"]);
 
-		Attachment attach;
-		int iAID = Convert.ToInt32(Request["aid"]);
+			Attachment attach;
+			int iAID = Convert.ToInt32(Request["aid"]);
 
-		msg = Inbox[(int)(iMsgID - 1)];
+			msg = Inbox[(int)(iMsgID - 1)];
 
-		attach = msg.Attachments[iAID - 1];
+			attach = msg.Attachments[iAID - 1];
 
-		Response.ContentType = "application/octet-stream";
-		Response.AddHeader("Content-Disposition", "attachment; filename=\"" + attach.FileName + "\"");
+			Response.ContentType = "application/octet-stream";
+			Response.AddHeader("Content-Disposition", "attachment; filename=\"" + attach.FileName + "\"");
 
-		Response.BinaryWrite(attach.GetBinaryData());
-
-		Inbox.Disconnect();
+			Response.BinaryWrite(attach.GetBinaryData());
+		}
+		finally
+		{
+			Inbox.Disconnect();
+		}
 	}
 
 	#region Web Form Generated Code

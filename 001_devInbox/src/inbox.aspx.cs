@@ -83,60 +83,65 @@ public class inbox : System.Web.UI.Page
 			lblSummary.Text = "Your inbox is empty.";
 		}
 
-		for (int i = Inbox.PageStart; i <= Inbox.PageEnd; i++)
+		try
 		{
-			msg = Inbox[i];
+			for (int i = Inbox.PageStart; i <= Inbox.PageEnd; i++)
+			{
+				msg = Inbox[i];
 
-			// From
-			sMsgFrom = "<a href=\"compose.aspx?new=true&amp;mailto=" + HttpUtility.HtmlEncode(HttpUtility.UrlEncode(msg.From.EMail)) + "\">" + HttpUtility.HtmlEncode((msg.From.Name == "") ? msg.From.EMail : msg.From.Name) + "</a>";
+				// From
+				sMsgFrom = "<a href=\"compose.aspx?new=true&amp;mailto=" + HttpUtility.HtmlEncode(HttpUtility.UrlEncode(msg.From.EMail)) + "\">" + HttpUtility.HtmlEncode((msg.From.Name == "") ? msg.From.EMail : msg.From.Name) + "</a>";
 
-			// Subject
-			sMsgSubject = "<a href=\"read.aspx?msgid=" + (i + 1) + "\">" + HttpUtility.HtmlEncode((msg.Subject.Length > 0) ? msg.Subject : "(no subject)") + "</a>";
+				// Subject
+				sMsgSubject = "<a href=\"read.aspx?msgid=" + (i + 1) + "\">" + HttpUtility.HtmlEncode((msg.Subject.Length > 0) ? msg.Subject : "(no subject)") + "</a>";
 			
-			// Date
-			sDate = msg.Date;
-			iPos = sDate.IndexOf((char)'+'); if (iPos > -1) { sDate = sDate.Substring(0, iPos - 1); }
-			iPos = sDate.IndexOf((char)'-'); if (iPos > -1) { sDate = sDate.Substring(0, iPos - 1); }
-			try { sDate = DateTime.Parse(sDate).ToShortDateString(); } catch { sDate = msg.Date; }
-			sDate = HttpUtility.HtmlEncode(sDate);
+				// Date
+				sDate = msg.Date;
+				iPos = sDate.IndexOf((char)'+'); if (iPos > -1) { sDate = sDate.Substring(0, iPos - 1); }
+				iPos = sDate.IndexOf((char)'-'); if (iPos > -1) { sDate = sDate.Substring(0, iPos - 1); }
+				try { sDate = DateTime.Parse(sDate).ToShortDateString(); } catch { sDate = msg.Date; }
+				sDate = HttpUtility.HtmlEncode(sDate);
 
-			sDel = "<input type=\"checkbox\" name=\"chkDel\" value=\"" + (i + 1) + "\">";
+				sDel = "<input type=\"checkbox\" name=\"chkDel\" value=\"" + (i + 1) + "\">";
 
-			if (msg.HasAttachments)
-			{
-				sAttachments = "<img src=images/attachment.gif width=8 height=12 align=absmiddle>";
-			}
-			else
-			{
-				sAttachments = "";
-			}
-
-			switch (msg.Priority)
-			{
-				case MessagePriority.High:
+				if (msg.HasAttachments)
 				{
-					sPriority = "<img src=images/phigh.gif width=13 height=13 align=absmiddle>";
-					break;
+					sAttachments = "<img src=images/attachment.gif width=8 height=12 align=absmiddle>";
 				}
-				case MessagePriority.Low:
+				else
 				{
-					sPriority = "<img src=images/plow.gif width=11 height=14 align=absmiddle>";
-					break;
+					sAttachments = "";
 				}
-				default:
+
+				switch (msg.Priority)
 				{
-					sPriority = "";
-					break;
+					case MessagePriority.High:
+					{
+						sPriority = "<img src=images/phigh.gif width=13 height=13 align=absmiddle>";
+						break;
+					}
+					case MessagePriority.Low:
+					{
+						sPriority = "<img src=images/plow.gif width=11 height=14 align=absmiddle>";
+						break;
+					}
+					default:
+					{
+						sPriority = "";
+						break;
+					}
 				}
+
+				sSize = utils.GetSizeText(msg.MessageSize);
+
+				sList = sList + "<tr><td>" + sDel + sPriority + "</td><td>" + sAttachments + "</td><td>" +
+					sMsgFrom + "</td><td>" + sMsgSubject + "</td><td align=right>" + sDate + "</td><td align=right nowrap>" + sSize + "</td></tr>";
 			}
-
-			sSize = utils.GetSizeText(msg.MessageSize);
-
-			sList = sList + "<tr><td>" + sDel + sPriority + "</td><td>" + sAttachments + "</td><td>" +
-				sMsgFrom + "</td><td>" + sMsgSubject + "</td><td align=right>" + sDate + "</td><td align=right nowrap>" + sSize + "</td></tr>";
 		}
-		
-		Inbox.Disconnect();
+		finally
+		{
+			Inbox.Disconnect();
+		}
 
 		if (iPage > 1)
 		{
@@ -200,7 +205,11 @@ public class inbox : System.Web.UI.Page
 		Inbox.Host = sServer;
 		Inbox.Username = sUserName;
 		Inbox.Password = sPassword;
-		Inbox.Connect();
+		if (!Inbox.Connect()) 
+		{ 
+			Inbox.Disconnect();
+			Response.Redirect("login.aspx?msg=" + Inbox.LastError);
+		}
 
 		if (("" + Request["chkDel"]) != "")
 		{

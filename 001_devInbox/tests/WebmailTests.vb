@@ -4,16 +4,17 @@ Imports MimeKit
 Public Class WebmailTests
     Private Const Plain As String = "Content-Type: text/plain" & vbLf & vbLf & "Hello Bob," & vbLf & "see you." & vbLf
 
-    ' HTML with a CID image as the richest alternative, a text attachment and a binary one.
+    ' HTML with a CID image and a script as the richest alternative, a text attachment, a binary one and an HTML one.
     Private Const Rich As String = "Content-Type: multipart/mixed; boundary=m" & vbLf & vbLf &
         "--m" & vbLf & "Content-Type: multipart/alternative; boundary=a" & vbLf & vbLf &
         "--a" & vbLf & "Content-Type: text/plain" & vbLf & vbLf & "plain version" & vbLf &
         "--a" & vbLf & "Content-Type: multipart/related; boundary=r" & vbLf & vbLf &
-        "--r" & vbLf & "Content-Type: text/html" & vbLf & vbLf & "<p>html version <img src=""cid:logo@x""></p>" & vbLf &
+        "--r" & vbLf & "Content-Type: text/html" & vbLf & vbLf & "<p>html version <img src=""cid:logo@x""></p><script>track()</script>" & vbLf &
         "--r" & vbLf & "Content-Type: image/gif" & vbLf & "Content-ID: <logo@x>" & vbLf & "Content-Transfer-Encoding: base64" & vbLf & vbLf & "R0lGODlhAQABAAAAACw=" & vbLf &
         "--r--" & vbLf & "--a--" & vbLf &
         "--m" & vbLf & "Content-Type: text/plain" & vbLf & "Content-Disposition: attachment; filename=note.txt" & vbLf & vbLf & "a note" & vbLf &
         "--m" & vbLf & "Content-Type: application/octet-stream" & vbLf & "Content-Disposition: attachment; filename=data.bin" & vbLf & "Content-Transfer-Encoding: base64" & vbLf & vbLf & "AAECAw==" & vbLf &
+        "--m" & vbLf & "Content-Type: text/html" & vbLf & "Content-Disposition: attachment; filename=page.html" & vbLf & vbLf & "<b>Hi</b><script>track()</script>" & vbLf &
         "--m--" & vbLf
 
     Public Sub New()
@@ -94,15 +95,20 @@ Public Class WebmailTests
         Assert.Equal("Mon, 14 Dec 2026 10:00:00 +0100", b.Field("lblDate"))
         Assert.Contains("<p>html version <img src=""getimg.aspx?cid=logo@x""></p>", b.Page)
         Assert.DoesNotContain("plain version", b.Page)
+        Assert.DoesNotContain("track()", b.Page)
         Assert.Matches("name=""cmdPrev""[^<]*disabled", b.Page)
         Assert.Matches("name=""cmdNext""[^<]*disabled", b.Page)
         Assert.Equal(Convert.FromBase64String("R0lGODlhAQABAAAAACw="), b.Bytes("getimg.aspx?cid=logo@x").Content.ReadAsByteArrayAsync().Result)
 
         Dim view As String = Regex.Match(b.Page, "viewattachment\.aspx\?type=text%2fplain&aid=[^""]+").Value
+        Dim html As String = Regex.Match(b.Page, "viewattachment\.aspx\?type=text%2fhtml&aid=[^""]+").Value
         b.Post("cmdInbox", "Inbox")
         Assert.EndsWith("/inbox.aspx?page=1", b.Url)
         b.Get(view)
         Assert.Contains("<pre>a note", b.Page)
+        b.Get(html)
+        Assert.Contains("<b>Hi</b>", b.Page)
+        Assert.DoesNotContain("track()", b.Page)
 
         Dim file As Net.Http.HttpResponseMessage = b.Bytes("getattachment.aspx?msgid=1&aid=2")
         Assert.Equal("application/octet-stream", file.Content.Headers.ContentType.MediaType)
@@ -159,12 +165,12 @@ Public Class WebmailTests
         b.Post("cmdForward", "Forward")
         Assert.Equal("", b.Field("txtTo"))
         Assert.Equal("FW: Hello", b.Field("txtSubject"))
-        Assert.Equal("note.txt (1 K)<br>data.bin (1 K)<br>", b.Field("lblAttachments"))
+        Assert.Equal("note.txt (1 K)<br>data.bin (1 K)<br>page.html (1 K)<br>", b.Field("lblAttachments"))
     End Sub
 
     <Fact> Public Sub ComposeSendsTheMessage()
         Dim b As Browser = Browser.SignIn()
-        b.Post("cmdCompose", "Compose")
+        b.Get("compose.aspx?new=true&mailto=")
         b.Post("txtTo", "devinbox@localhost", "txtFromName", "Bob", "txtFromEmail", "bob@localhost", "txtSubject", "From the web", "Content", "Hi there", "cmdSend", "Send")
         Assert.Contains("Your email has been sent.", b.Page)
         WaitFor(1)
@@ -211,5 +217,7 @@ Public Class WebmailTests
         Dim data As New System.IO.MemoryStream
         part.Content.DecodeTo(data)
         Assert.Equal(New Byte() {1, 2, 3}, data.ToArray())
+        b.Get("compose.aspx")
+        Assert.Equal("(none)<br>", b.Field("lblAttachments"))
     End Sub
 End Class

@@ -36,8 +36,8 @@ Public Class MessageViewer
                         html = ReplaceCIDs(part.Body, mMsg.InlineAttachments)
                         'Handle all the inline attachments that are inside the actual message
                         html = ReplaceCIDs(html, mMsg.Attachments)
-                        'Now just plug the html in
-                        sBody.Append(html)
+                        'Now plug the html in, with its scripts and other active content taken out
+                        sBody.Append(New Ganss.Xss.HtmlSanitizer().Sanitize(html))
                     Case "text/enriched", "text/richtext"
                         sBody.Append(devBiz.Net.Mail.Codecs.RichtextCodec.RichtextToHtml(part.Body))
 
@@ -50,7 +50,7 @@ Public Class MessageViewer
                    = part.GetBinaryBody
                 sBody.Append("<img src=getimg.aspx?cid=" & key & ">")
             Else
-                sBody.Append("<b>Unhandled Type</b>: " & [ctype])
+                sBody.Append("<b>Unhandled Type</b>: " & System.Web.HttpUtility.HtmlEncode([ctype]))
             End If
         Next
 

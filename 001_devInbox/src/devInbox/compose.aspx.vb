@@ -48,8 +48,8 @@ Namespace devInbox
                     msg = New devBiz.Net.Mail.MailMessage
                     If Request("mailto") <> "" Then
                         msg.To.Add(Request("mailto"))
-                        Session("devInboxMessage") = msg
                     End If
+                    Session("devInboxMessage") = msg
                 End If
             End If
 
@@ -123,6 +123,7 @@ Namespace devInbox
             Else
                 lblMsg.Text = "Your email has been sent."
                 msg = New devBiz.Net.Mail.MailMessage
+                Session("devInboxMessage") = msg
             End If
         End Sub
 

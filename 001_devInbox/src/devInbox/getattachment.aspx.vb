@@ -26,27 +26,29 @@ Namespace devInbox
 
             CheckLogin()
 
-            iMsgID = Request("msgid")
+            Try
+                iMsgID = Request("msgid")
 
-            Dim a As devBiz.Net.Mail.Attachment
-            Dim aID As Integer
-            aID = Request("aid")
+                Dim a As devBiz.Net.Mail.Attachment
+                Dim aID As Integer
+                aID = Request("aid")
 
-            msg = Inbox(iMsgID - 1)
-            a = msg.Attachments(aID - 1)
+                msg = Inbox(iMsgID - 1)
+                a = msg.Attachments(aID - 1)
 
-            If a.ContentType = "" Then
-                Response.ContentType = "application/octet-stream"
-            Else
-                Response.ContentType = a.ContentType
-            End If
+                If a.ContentType = "" Then
+                    Response.ContentType = "application/octet-stream"
+                Else
+                    Response.ContentType = a.ContentType
+                End If
 
-            Dim sFilename As String = a.ProposedFilename
+                Dim sFilename As String = a.ProposedFilename
 
-            Response.AddHeader("Content-Disposition", "attachment; filename=""" & sFilename & """")
-            Response.BinaryWrite(a.GetBinaryData)
-
-            Inbox.Disconnect()
+                Response.AddHeader("Content-Disposition", "attachment; filename=""" & sFilename & """")
+                Response.BinaryWrite(a.GetBinaryData)
+            Finally
+                Inbox.Disconnect()
+            End Try
 
         End Sub
 

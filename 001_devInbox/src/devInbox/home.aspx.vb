@@ -29,7 +29,7 @@ Public Class viewattachment
         Dim data() As Byte = CType(Session("devInboxAtt-" & id), Byte())
         If type.StartsWith("text") Then
             If type = "text/html" Then
-                lblBody.Text = System.Text.Encoding.Default.GetString(data)
+                lblBody.Text = New Ganss.Xss.HtmlSanitizer().Sanitize(System.Text.Encoding.Default.GetString(data))
             Else
                 lblBody.Text = "<pre>" & Server.HtmlEncode(System.Text.Encoding.Default.GetString(data)) & "</pre>"
             End If

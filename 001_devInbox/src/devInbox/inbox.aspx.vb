@@ -85,62 +85,64 @@ Namespace devInbox
                 lblSummary.Text = "Your inbox is empty."
             End If
 
-            For i = mailbox.PageStart To mailbox.PageEnd
-                msg = mailbox(i)
+            Try
+                For i = mailbox.PageStart To mailbox.PageEnd
+                    msg = mailbox(i)
 
-                ' From
-                If msg.From.Name = "" Then
-                    sFrom = "<a href=""compose.aspx?new=true&mailto=" & Server.UrlEncode(msg.From.EMail) & """>" & Server.HtmlEncode(msg.From.EMail) & "</a>"
-                Else
-                    sFrom = "<a href=""compose.aspx?new=true&mailto=" & Server.UrlEncode(msg.From.EMail) & """>" & Server.HtmlEncode(msg.From.Name) & "</a>"
-                End If
+                    ' From
+                    If msg.From.Name = "" Then
+                        sFrom = "<a href=""compose.aspx?new=true&mailto=" & Server.UrlEncode(msg.From.EMail) & """>" & Server.HtmlEncode(msg.From.EMail) & "</a>"
+                    Else
+                        sFrom = "<a href=""compose.aspx?new=true&mailto=" & Server.UrlEncode(msg.From.EMail) & """>" & Server.HtmlEncode(msg.From.Name) & "</a>"
+                    End If
 
-                ' Subject
-                sSubject = "<a href=""read.aspx?msgid=" & i + 1 & """>" & IIf(msg.Subject.Length > 0, Server.HtmlEncode(msg.Subject), "(no subject)") & "</a>"
+                    ' Subject
+                    sSubject = "<a href=""read.aspx?msgid=" & i + 1 & """>" & IIf(msg.Subject.Length > 0, Server.HtmlEncode(msg.Subject), "(no subject)") & "</a>"
 
-                ' Date
-                sDate = msg.Date
-                k = InStr(sDate, "+")
-                If k <> 0 Then
-                    sDate = Left(sDate, k - 1)
-                End If
-                k = InStr(sDate, "-")
-                If k <> 0 Then
-                    sDate = Left(sDate, k - 1)
-                End If
-                Try
-                    Dim d As DateTime
-                    d = DateTime.Parse(sDate)
-                    sDate = d.ToShortDateString
-                Catch
-                End Try
+                    ' Date
+                    sDate = msg.Date
+                    k = InStr(sDate, "+")
+                    If k <> 0 Then
+                        sDate = Left(sDate, k - 1)
+                    End If
+                    k = InStr(sDate, "-")
+                    If k <> 0 Then
+                        sDate = Left(sDate, k - 1)
+                    End If
+                    Try
+                        Dim d As DateTime
+                        d = DateTime.Parse(sDate)
+                        sDate = d.ToShortDateString
+                    Catch
+                    End Try
 
-                ' Select
-                sSelect = "<input type=""checkbox"" name=""chkDel"" value=""" & i + 1 & """>"
+                    ' Select
+                    sSelect = "<input type=""checkbox"" name=""chkDel"" value=""" & i + 1 & """>"
 
-                ' Attachment
-                If msg.HasAttachments = True Then
-                    sAttachment = "<img src=images/attachment.gif width=8 height=12 align=absmiddle>"
-                Else
-                    sAttachment = ""
-                End If
+                    ' Attachment
+                    If msg.HasAttachments = True Then
+                        sAttachment = "<img src=images/attachment.gif width=8 height=12 align=absmiddle>"
+                    Else
+                        sAttachment = ""
+                    End If
 
-                ' Priority
-                Select Case msg.Priority
-                    Case devBiz.Net.Mail.MessagePriority.High
-                        sPriority = "<img src=images/phigh.gif width=13 height=13 align=absmiddle>"
-                    Case devBiz.Net.Mail.MessagePriority.Low
-                        sPriority = "<img src=images/plow.gif width=11 height=14 align=absmiddle>"
-                    Case Else
-                        sPriority = ""
-                End Select
+                    ' Priority
+                    Select Case msg.Priority
+                        Case devBiz.Net.Mail.MessagePriority.High
+                            sPriority = "<img src=images/phigh.gif width=13 height=13 align=absmiddle>"
+                        Case devBiz.Net.Mail.MessagePriority.Low
+                            sPriority = "<img src=images/plow.gif width=11 height=14 align=absmiddle>"
+                        Case Else
+                            sPriority = ""
+                    End Select
 
-                sSize = utils.GetSizeText(msg.MessageSize)
+                    sSize = utils.GetSizeText(msg.MessageSize)
 
-                strHTML = strHTML & "<tr><td>" & sSelect & sPriority & "</td><td>" & sAttachment & "</td><td>" & sFrom & "</td><td>" & sSubject & "</td><td align=right>" & Server.HtmlEncode(sDate) & "</td><td align=right nowrap>" & sSize & "</td></tr>"
-            Next
-
-            mailbox.Disconnect()
+                    strHTML = strHTML & "<tr><td>" & sSelect & sPriority & "</td><td>" & sAttachment & "</td><td>" & sFrom & "</td><td>" & sSubject & "</td><td align=right>" & Server.HtmlEncode(sDate) & "</td><td align=right nowrap>" & sSize & "</td></tr>"
+                Next
+            Finally
+                mailbox.Disconnect()
+            End Try
 
             If lCurr > 1 Then
                 sPrevious = "<a href=inbox.aspx?page=" & lCurr - 1 & ">&lt; Previous " & iPageSize & "</a>"
@@ -176,7 +178,10 @@ Namespace devInbox
             mailbox.Host = sServer
             mailbox.Username = sUserName
             mailbox.Password = sPassword
-            mailbox.Connect()
+            If mailbox.Connect <> True Then
+                mailbox.Disconnect()
+                Response.Redirect("login.aspx?msg=" & mailbox.LastError)
+            End If
 
             If Request("chkDel") <> "" Then
                 Dim y() As String = Split(Request("chkDel"), ",")

@@ -25,7 +25,7 @@ namespace devInbox
 				txtServer.Text = (string)Session["devInboxServer"];
 				txtUsername.Text = (string)Session["devInboxUserName"];
 
-				if (Request["msg"] != null) { lblMsg.Text = Request["msg"]; }
+				if (Request["msg"] != null) { lblMsg.Text = Server.HtmlEncode(Request["msg"]); }
 
 			}
 		}

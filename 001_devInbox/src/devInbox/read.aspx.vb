@@ -79,6 +79,7 @@ Public Class read
             msg = Inbox(CInt(iMsgID - 1))
         Catch
             Inbox.Disconnect()
+            GoToInbox()
             Exit Sub
         End Try
         Dim sFrom, sPriorityIcon As String
