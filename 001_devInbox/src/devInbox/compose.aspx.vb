@@ -102,8 +102,6 @@ Namespace devInbox
         End Sub
 
         Sub SendTheMessage()
-            Dim success As Boolean
-            success = True
             SaveMessage()
             If txtTo.Text = "" Then
                 lblMsg.Text = "Please specify an email address to send your message to."
@@ -118,7 +116,7 @@ Namespace devInbox
             msg.SMTPServer.Username = sUserName
             msg.SMTPServer.Password = sPassword
 
-            If msg.Send() <> success Then
+            If Not msg.Send() Then
                 lblMsg.Text = "Your email couldn't be sent.<br>devMail.Net returns an error:<br><br><i>" & msg.SMTPServer.LastError & "</i>"
             Else
                 lblMsg.Text = "Your email has been sent."
@@ -127,11 +125,11 @@ Namespace devInbox
             End If
         End Sub
 
-        Private Sub cmdSave_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSend.ServerClick
+        Private Sub cmdSend_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSend.ServerClick
             SendTheMessage()
         End Sub
 
-        Private Sub cmdAttachments1_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAttachments.ServerClick
+        Private Sub cmdAttachments_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAttachments.ServerClick
             SaveMessage()
             Response.Redirect("attachments.aspx?reply=true")
         End Sub
