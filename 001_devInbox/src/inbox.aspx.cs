@@ -97,8 +97,8 @@ public class inbox : System.Web.UI.Page
 			
 				// Date
 				sDate = msg.Date;
-				iPos = sDate.IndexOf((char)'+'); if (iPos > -1) { sDate = sDate.Substring(0, iPos - 1); }
-				iPos = sDate.IndexOf((char)'-'); if (iPos > -1) { sDate = sDate.Substring(0, iPos - 1); }
+				iPos = sDate.IndexOf('+'); if (iPos > -1) { sDate = sDate.Substring(0, iPos - 1); }
+				iPos = sDate.IndexOf('-'); if (iPos > -1) { sDate = sDate.Substring(0, iPos - 1); }
 				try { sDate = DateTime.Parse(sDate).ToShortDateString(); } catch { sDate = msg.Date; }
 				sDate = HttpUtility.HtmlEncode(sDate);
 

@@ -51,7 +51,7 @@ Namespace devInbox
             Dim i As Integer
             Dim iPageCount As Integer
 
-            Dim lCurr As Integer
+            Dim iPage As Integer
 
             Dim k As Integer
             Dim sFrom, sSubject, sDate, sAttachment, sPriority, sSize, sSelect, sPrevious, sNext As String
@@ -64,15 +64,15 @@ Namespace devInbox
                 Response.Redirect("login.aspx?msg=" & mailbox.LastError)
             End If
 
-            lCurr = Request("page")
-            If lCurr = 0 Then
-                lCurr = 1
+            iPage = Request("page")
+            If iPage = 0 Then
+                iPage = 1
             End If
 
-            Session("devInboxPage") = lCurr
+            Session("devInboxPage") = iPage
 
             mailbox.PageSize = iPageSize
-            mailbox.Page = lCurr
+            mailbox.Page = iPage
 
             iPageCount = mailbox.PageCount
 
@@ -144,14 +144,14 @@ Namespace devInbox
                 mailbox.Disconnect()
             End Try
 
-            If lCurr > 1 Then
-                sPrevious = "<a href=inbox.aspx?page=" & lCurr - 1 & ">&lt; Previous " & iPageSize & "</a>"
+            If iPage > 1 Then
+                sPrevious = "<a href=inbox.aspx?page=" & iPage - 1 & ">&lt; Previous " & iPageSize & "</a>"
             Else
                 sPrevious = "&lt; Previous " & iPageSize
             End If
 
-            If lCurr < iPageCount Then
-                sNext = "<a href=inbox.aspx?page=" & lCurr + 1 & ">Next " & iPageSize & " &gt;</a>"
+            If iPage < iPageCount Then
+                sNext = "<a href=inbox.aspx?page=" & iPage + 1 & ">Next " & iPageSize & " &gt;</a>"
             Else
                 sNext = "Next " & iPageSize & " &gt;"
             End If
@@ -165,9 +165,7 @@ Namespace devInbox
         End Sub
 
         Private Sub cmdCompose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCompose.Click
-            Dim msgNew As New devBiz.Net.Mail.MailMessage
-
-            Session("devInboxMessage") = msgNew
+            Session("devInboxMessage") = New devBiz.Net.Mail.MailMessage
 
             Response.Redirect("compose.aspx")
         End Sub
@@ -184,11 +182,9 @@ Namespace devInbox
             End If
 
             If Request("chkDel") <> "" Then
-                Dim y() As String = Split(Request("chkDel"), ",")
-                Dim x As String
-                For i = 0 To y.Length - 1
-                    x = y(i)
-                    mailbox.DeleteMessage(CInt(x), True)
+                Dim sMsgIDs() As String = Split(Request("chkDel"), ",")
+                For i = 0 To sMsgIDs.Length - 1
+                    mailbox.DeleteMessage(CInt(sMsgIDs(i)), True)
                 Next
 
             End If
