@@ -48,30 +48,30 @@ Public Class attachments
     End Sub
 
     Private Sub cmdAttach_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAttach.Click
-        Dim tmp As New devBiz.Net.Mail.Attachment
+        Dim newAttachment As New devBiz.Net.Mail.Attachment
         ' With no file chosen nothing is added, but the list is still redrawn.
         If Not (txtFile.PostedFile Is Nothing OrElse txtFile.PostedFile.FileName = "") Then
             ' The posted name may carry the client's full path. Only its last segment is kept.
-            tmp.FileName = (New IO.FileInfo(txtFile.PostedFile.FileName)).Name
-            tmp.LoadFromStream(txtFile.PostedFile.InputStream)
-            tmp.ContentType = devBiz.Net.Mail.MimeInfo.GetMimeType((New IO.FileInfo(txtFile.PostedFile.FileName)).Extension)
+            newAttachment.FileName = (New IO.FileInfo(txtFile.PostedFile.FileName)).Name
+            newAttachment.LoadFromStream(txtFile.PostedFile.InputStream)
+            newAttachment.ContentType = devBiz.Net.Mail.MimeInfo.GetMimeType((New IO.FileInfo(txtFile.PostedFile.FileName)).Extension)
 
-            msg.Attachments.Add(tmp)
+            msg.Attachments.Add(newAttachment)
             Session("devInboxMessage") = msg
         End If
         DisplayAttachments()
     End Sub
 
     Sub DisplayAttachments()
-        Dim att As devBiz.Net.Mail.Attachment, str As String
+        Dim att As devBiz.Net.Mail.Attachment, sFileName As String
 
         ' Clearing first lets this run after every change without listing an attachment twice.
         lstAttachments.Items.Clear()
 
         For Each att In msg.Attachments
-            str = (New IO.FileInfo(att.FileName)).Name
+            sFileName = (New IO.FileInfo(att.FileName)).Name
 
-            lstAttachments.Items.Add(str & " (" & utils.GetSizeText(att.FileSize) & ")")
+            lstAttachments.Items.Add(sFileName & " (" & utils.GetSizeText(att.FileSize) & ")")
         Next
     End Sub
 

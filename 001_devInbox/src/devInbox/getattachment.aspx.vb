@@ -42,9 +42,7 @@ Namespace devInbox
                     Response.ContentType = a.ContentType
                 End If
 
-                Dim sFilename As String = a.ProposedFilename
-
-                Response.AddHeader("Content-Disposition", "attachment; filename=""" & sFilename & """")
+                Response.AddHeader("Content-Disposition", "attachment; filename=""" & a.ProposedFilename & """")
                 Response.BinaryWrite(a.GetBinaryData)
             Finally
                 Inbox.Disconnect()

@@ -28,8 +28,8 @@ Public Class WebForm1
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Not Page.IsPostBack Then
-            txtServer.Text = CType(Session("devInboxServer"), String)
-            txtUsername.Text = CType(Session("devInboxUserName"), String)
+            txtServer.Text = Session("devInboxServer")
+            txtUsername.Text = Session("devInboxUserName")
 
             If Not Request("msg") = "" Then
                 lblMsg.Text = Server.HtmlEncode(Request("msg"))

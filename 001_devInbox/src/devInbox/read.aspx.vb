@@ -53,9 +53,9 @@ Public Class read
     End Sub
 
     Sub CheckLogin()
-        sServer = CType(Session("devInboxServer"), String)
-        sUserName = CType(Session("devInboxUserName"), String)
-        sPassword = CType(Session("devInboxPassword"), String)
+        sServer = Session("devInboxServer")
+        sUserName = Session("devInboxUserName")
+        sPassword = Session("devInboxPassword")
 
         If sUserName = "" Then
             Response.Redirect("login.aspx")
@@ -71,12 +71,12 @@ Public Class read
 
     Sub DisplayMessage()
         Dim iCount As Integer = 0
-        Dim sIcon, sContentType, sAttachmentBody As String
+        Dim sIcon, sContentType, sAttachmentName As String
         Dim attachment As Attachment
         Dim appPath As String = Path.GetFullPath(System.AppDomain.CurrentDomain.BaseDirectory)
 
         Try
-            msg = Inbox(CInt(iMsgID - 1))
+            msg = Inbox(iMsgID - 1)
         Catch
             Inbox.Disconnect()
             GoToInbox()
@@ -121,21 +121,21 @@ Public Class read
             End If
 
 
-            sAttachmentBody = Server.HtmlEncode("" & attachment.ProposedFilename)
+            sAttachmentName = Server.HtmlEncode("" & attachment.ProposedFilename)
 
             If sContentType.StartsWith("text/html") Or sContentType.StartsWith("text/plain") Or sContentType.StartsWith("message") Then
                 Dim key As String = Guid.NewGuid.ToString()
                 Session.Item("devInboxAtt-" & key) = attachment.GetBinaryData
                 With lblAttachments
                     .Text &= sIcon & "<a href=""viewattachment.aspx?type=" & Server.HtmlEncode(Server.UrlEncode(sContentType)) & _
-                    "&aid=" & key & """ target=_blank>" & sAttachmentBody & "</a>" & _
+                    "&aid=" & key & """ target=_blank>" & sAttachmentName & "</a>" & _
                     " (" & GetSizeText(attachment.FileSize) & ")&nbsp;&nbsp;"
                 End With
             Else
                 With lblAttachments
                     lblAttachments.Text &= sIcon & _
                       "<a href=""getattachment.aspx?msgid=" & iMsgID & "&aid=" & iCount & """>" & _
-                            sAttachmentBody & "</a>" & _
+                            sAttachmentName & "</a>" & _
                             " (" & GetSizeText(attachment.FileSize) & ")&nbsp;&nbsp;"
                 End With
             End If
@@ -165,7 +165,7 @@ Public Class read
 
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
         CheckLogin()
-        Inbox.DeleteMessage(CInt(iMsgID), True)
+        Inbox.DeleteMessage(iMsgID, True)
         Inbox.Disconnect()
         Session("devInboxMessages") = ""
         GoToInbox()

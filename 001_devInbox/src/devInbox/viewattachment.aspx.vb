@@ -26,7 +26,7 @@ Public Class viewattachment
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim id As String = Request("aid")
         Dim type As String = Request("type")
-        Dim data() As Byte = CType(Session("devInboxAtt-" & id), Byte())
+        Dim data() As Byte = Session("devInboxAtt-" & id)
         If type.StartsWith("text") Then
             If type = "text/html" Then
                 lblBody.Text = New Ganss.Xss.HtmlSanitizer().Sanitize(System.Text.Encoding.Default.GetString(data))
@@ -37,7 +37,7 @@ Public Class viewattachment
             Dim tmpMessage As New devBiz.Net.Mail.MailMessage
             Dim stream As New System.IO.MemoryStream
             stream.Write(data, 0, data.Length)
-            stream.Seek(0, 0)
+            stream.Seek(0, IO.SeekOrigin.Begin)
             tmpMessage.LoadMessageFromStream(stream)
             lblBody.Text &= New MessageViewer(tmpMessage, True).ToString
         End If
