@@ -28,8 +28,6 @@ Public Class frmMain
     End Sub
 
     Public Sub CheckInstall()
-        Dim bGAC As Boolean = True
-
         Dim asm As [Assembly]
 
         ' Returns Nothing instead of throwing when no matching assembly is found, which selects
@@ -44,7 +42,7 @@ Public Class frmMain
 
             lblLocation.Text = asm.Location
 
-            If asm.GlobalAssemblyCache = bGAC Then
+            If asm.GlobalAssemblyCache Then
                 lblGAC.Text = "Yes"
             Else
                 lblGAC.Text = "No"
